@@ -24,7 +24,7 @@ Public Class PesMandats
     ''' The transfer runs on the UI thread, and DoEvents lets the window repaint before and after
     ''' it.
     ''' </summary>
-    Private Sub PesMandats_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub PesMandats_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Shown
         startMdt.Mandats.Show()
         Me.Refresh()
         Application.DoEvents()
