@@ -50,7 +50,9 @@ Module Signature
 
         ' On ne garde pas les espaces
         docXml.PreserveWhitespace = False
-        Dim sourceReader As New XmlTextReader(FileName)
+        ' The file is UTF-8 whatever its declaration says (see SerializeObjectUtf8AndReplace), so
+        ' it is read as UTF-8; the signed copy is written the same way.
+        Dim sourceReader As New XmlTextReader(New System.IO.StreamReader(FileName, Encoding.UTF8))
         ' With no resolver, external entities and DTDs referenced by the input are not fetched
         ' while loading.
         sourceReader.XmlResolver = Nothing
@@ -182,8 +184,10 @@ Module Signature
         ' External resources are not resolved while loading the file to verify.
         docXml.XmlResolver = Nothing
 
-        ' Load the passed XML file using its name.
-        docXml.Load(FileName)
+        ' Load the passed XML file as the UTF-8 that SignXmlFile writes.
+        Using reader As New System.IO.StreamReader(FileName, Encoding.UTF8)
+            docXml.Load(reader)
+        End Using
 
         ' Create a new SignedXml object and pass it
         ' the XML document class.

@@ -56,7 +56,7 @@ Public Class JobTests
         Dim serial = Certificates.Make()
         Dim t As New Transfer
         Directory.CreateDirectory(t.Folder & "signes")
-        t.Write("MandatAl", Header("VRAI", serial), Bordereau("1"), Piece("1"), Line("1000,00"))
+        t.Write("MandatAl", Header("VRAI", serial), Bordereau("1"), Piece("1"), Line("1000,00", tiers:="||T1|01|1||HÔTEL DES SÈVRES|"))
         t.Write("MandatPJ")
         t.Run()
 
