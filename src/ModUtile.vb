@@ -52,13 +52,11 @@ Module ModUtile
         Dim strResult As String = s.ToString
 
         s.Close()
-        ' A StringWriter always makes the XML declaration say utf-16. This rewrites that text, and
-        ' any other occurrence of "utf-16" in the content. The file written below is UTF-8 without
-        ' a byte-order mark, whatever the declaration then says.
-        strResult = strResult.Replace("utf-16", "ISO-8859-1")
-        ' This affects the whole document, not only the ds declaration. Every escaped quote in
-        ' element text or attribute values also becomes a raw quote.
-        strResult = strResult.Replace("&quot;", """")
+        ' A StringWriter always makes the XML declaration say utf-16. Only that first occurrence is
+        ' rewritten, to the UTF-8 (without a byte-order mark) that the file is written in below.
+        strResult = Replace(strResult, "utf-16", "UTF-8", 1, 1)
+        ' Only the quotes of the ds declaration are turned back; quotes in the data stay escaped.
+        strResult = strResult.Replace("xmldsig#&quot; Id= &quot;", "xmldsig#"" Id= """)
 
         sw = New StreamWriter(filename, False, Utf8Enc)
         sw.Write(strResult)
@@ -84,9 +82,9 @@ Module ModUtile
             ns.Add("buda", "http://www.minefi.gouv.fr/cp/helios/pes/budget/r0/aller")
             ns.Add("cm", "http://www.minefi.gouv.fr/cp/helios/pes/commun")
             ns.Add("depa", "http://www.minefi.gouv.fr/cp/helios/pes/depense/r0/aller")
-            ' This form puts the Id text straight after the namespace, with no space. No quotes
-            ' are restored in this method, so the file keeps &quot; inside the ds namespace value.
-            ns.Add("ds", "http://www.w3.org/2000/09/xmldsig#" & """Id= " & startMdt.IdSignature)
+            ' As in SerializeObjectUtf8AndReplace, the quotes of the ds declaration are turned
+            ' back below, so the text ends as an Id attribute beside xmlns:ds.
+            ns.Add("ds", "http://www.w3.org/2000/09/xmldsig#"" Id= """ & startMdt.IdSignature)
             ns.Add("empa", "http://www.minefi.gouv.fr/cp/helios/pes/emprunt/r0/aller")
             ns.Add("mara", "http://www.minefi.gouv.fr/cp/helios/pes/marche/r0/aller")
             ns.Add("reca", "http://www.minefi.gouv.fr/cp/helios/pes/recette/r0/aller")
@@ -97,7 +95,9 @@ Module ModUtile
 
             ns.Add("xenc", "http://www.w3.org/2001/04/xmlenc#")
             ns.Add("xsi", "http://www.w3.org/2001/XMLSchema-instance")
-            x.Serialize(sw, aObject, ns)
+            Dim s As New StringWriter()
+            x.Serialize(s, aObject, ns)
+            sw.Write(Replace(s.ToString, "utf-16", "iso-8859-1", 1, 1).Replace("xmldsig#&quot; Id= &quot;", "xmldsig#"" Id= """))
         Catch ex As Exception
             MsgBox(ex.Message)
         End Try

@@ -70,12 +70,10 @@ Friend Class Transfer
         Return Directory.GetFiles(Folder & subFolder).Select(Function(p) Path.GetFileName(p)).Where(Function(n) n.StartsWith(prefix)).ToArray()
     End Function
 
-    ''' <summary>The one unsigned expense file of the run, read as the UTF-8 it is written in.</summary>
+    ''' <summary>The one unsigned expense file of the run, read as its declaration says.</summary>
     Public Function Xml() As XDocument
-        Dim names = Written("C:\Helios\DEPENSES-")
-        Assert.Single(names)
-        Using reader As New StreamReader(Folder & names(0), System.Text.Encoding.UTF8)
-            Return XDocument.Load(reader)
+        Using stream = File.OpenRead(Folder & Assert.Single(Written("C:\Helios\DEPENSES-")))
+            Return XDocument.Load(stream)
         End Using
     End Function
 End Class

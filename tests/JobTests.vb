@@ -9,7 +9,7 @@ Public Class JobTests
         t.Write("MandatAl", Header(),
                 Bordereau("12", count:="2", ht:="1530,00", tva:="300,00"),
                 Piece("1", refs:={"01|PJ1|a.pdf", "02|PJ2|b.pdf"}),
-                Line("1000,00", "200,00", tiers:="12345678900011|2|F1|20|2||PAPETERIE|"),
+                Line("1000,00", "200,00", tiers:="12345678900011|2|F1|20|2||PAPETERIE ""L'ÉCRITOIRE""|Formulaires utf-16"),
                 Line("500,00", "100,00"),
                 Piece("2", mode:="1"), Line("30,00"),
                 Bordereau("13", ht:="75,00"), Piece("1"), Line("75,00"))
@@ -26,7 +26,8 @@ Public Class JobTests
         Dim lines = first.Elements("LigneDePiece").ToList()
         Assert.Equal({"1", "2"}, lines.Select(Function(l) V(l, "IdLigne")))
         Assert.Equal({"1000.00", "500.00"}, lines.Select(Function(l) V(l, "MtHT")))
-        Assert.Equal({"PAPETERIE", "DUPONT"}, lines.Select(Function(l) V(l, "Nom")))
+        Assert.Equal({"PAPETERIE ""L'ÉCRITOIRE""", "DUPONT"}, lines.Select(Function(l) V(l, "Nom")))
+        Assert.Equal("Formulaires utf-16", V(lines(0), "ComplNom"))
         Assert.Equal("12345678900011", V(lines(0), "IdTiers"))
         Assert.Equal({"1"}, bordereaux(0).Elements("Piece")(1).Descendants("IdLigne").Select(Function(e) e.Attribute("V").Value))
     End Sub
@@ -99,6 +100,7 @@ Public Class JobTests
         Dim folder = New Transfer().Folder
         Dim original As New TInfoTiersDepense With {.Nom = New Base_Texte38 With {.V = "Hélène Éléonore"}}
         Dim nameIn = Function(o As Object) CType(o, TInfoTiersDepense).Nom.V
+        startMdt.IdSignature = "IDPES1"
 
         ModUtile.SerializeObject(folder & "latin.xml", original)
         Assert.Equal(original.Nom.V, nameIn(ModUtile.DeSerializeObject(folder & "latin.xml", GetType(TInfoTiersDepense))))
@@ -108,5 +110,10 @@ Public Class JobTests
         Assert.Equal(original.Nom.V, nameIn(ModUtile.DeSerializeObjectUtf8(folder & "replace.xml", GetType(TInfoTiersDepense))))
         Dim text = File.ReadAllText(folder & "replace.xml", System.Text.Encoding.UTF8)
         Assert.Equal(original.Nom.V, nameIn(ModUtile.DeSerializeStrUtf8(text, GetType(TInfoTiersDepense))))
+        For Each written In {"utf8.xml", "replace.xml"}
+            Dim root = XDocument.Load(folder & written).Root
+            Assert.Equal("http://www.w3.org/2000/09/xmldsig#", root.GetNamespaceOfPrefix("ds").NamespaceName)
+            Assert.Equal("IDPES1", root.Attribute("Id").Value)
+        Next
     End Sub
 End Class
