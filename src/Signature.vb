@@ -292,14 +292,15 @@ Module Signature
 
 
         Dim signingTimeElem As XmlElement = xmlDoc.CreateElement("xad", "SigningTime", xadesUrl)
-        signingTimeElem.InnerText = DateTime.Now.ToString("yyyy-MM-ddTHH:mm:ssZ")
+        signingTimeElem.InnerText = DateTime.UtcNow.ToString("yyyy-MM-ddTHH:mm:ssZ")
 
         Dim signingCertificateElem As XmlElement = xmlDoc.CreateElement("xad", "SigningCertificate", xadesUrl)
         Dim certElem As XmlElement = xmlDoc.CreateElement("xad", "Cert", xadesUrl)
         Dim certDigestElem As XmlElement = xmlDoc.CreateElement("xad", "CertDigest", xadesUrl)
         Dim digestMethodElem As XmlElement = xmlDoc.CreateElement("xad", "DigestMethod", xadesUrl)
         Dim digestMethodAttr As XmlAttribute = xmlDoc.CreateAttribute("Algorithm")
-        digestMethodAttr.Value = "http://www.w3.org/2001/04/xmldsig-more#rsa-sha256"
+        ' GetCertHash is the SHA-1 hash of the certificate.
+        digestMethodAttr.Value = "http://www.w3.org/2000/09/xmldsig#sha1"
         digestMethodElem.Attributes.Append(digestMethodAttr)
         certDigestElem.AppendChild(digestMethodElem)
         Dim digestValueElem As XmlElement = xmlDoc.CreateElement("xad", "DigestValue", xadesUrl)
@@ -315,12 +316,12 @@ Module Signature
         issuerSerialElem.AppendChild(X509IssuerNameElem)
 
         '########################################################
-        'Problème avec la récupération du SerialNumber:
-        'Problème de formatage du nombre
+        'SerialNumber est en hexadécimal : il est converti en décimal par tranches de 12 digits,
+        'accumulées dans un entier sans limite de taille
 
         Dim X509SerialNumberElem As XmlElement = xmlDoc.CreateElement("ds", "X509SerialNumber", dsigUrl)
 
-        X509SerialNumberElem.InnerText = ""
+        Dim serialValue As System.Numerics.BigInteger = 0
 
         Dim currentLongDigit As Integer = 0
         Dim remainderLongDigit As Integer = 12  'Nombre de digits traités à chaque fois
@@ -332,13 +333,14 @@ Module Signature
                 remainderLongDigit = certificat.SerialNumber.Length - currentLongDigit
             End If
             Dim tempLongSerial As Long = Long.Parse(certificat.SerialNumber.Substring(currentLongDigit, remainderLongDigit), System.Globalization.NumberStyles.AllowHexSpecifier)
-            X509SerialNumberElem.InnerText += tempLongSerial.ToString
+            serialValue = serialValue * System.Numerics.BigInteger.Pow(16, remainderLongDigit) + tempLongSerial
             If nextLongDigit >= certificat.SerialNumber.Length Then
                 'Sortir de la boucle si on est arrivé au bout
                 Exit While
             End If
             currentLongDigit += remainderLongDigit
         End While
+        X509SerialNumberElem.InnerText = serialValue.ToString
         '#################################################################################
 
         issuerSerialElem.AppendChild(X509SerialNumberElem)
@@ -365,7 +367,8 @@ Module Signature
         Dim sigPolicyHashElem As XmlElement = xmlDoc.CreateElement("xad", "SigPolicyHash", xadesUrl)
         Dim digestMethodElem2 As XmlElement = xmlDoc.CreateElement("xad", "DigestMethod", xadesUrl)
         Dim digestMethodAttr2 As XmlAttribute = xmlDoc.CreateAttribute("Algorithm")
-        digestMethodAttr2.Value = "http://www.w3.org/2001/04/xmldsig-more#rsa-sha256"
+        ' The policy hash below is a 20-byte SHA-1 value.
+        digestMethodAttr2.Value = "http://www.w3.org/2000/09/xmldsig#sha1"
         digestMethodElem2.Attributes.Append(digestMethodAttr2)
         sigPolicyHashElem.AppendChild(digestMethodElem2)
 

@@ -1,4 +1,5 @@
 Imports System.IO.Compression
+Imports System.Security.Cryptography
 
 ''' <summary>One test a job of the program, each through startMdt.main.</summary>
 Public Class JobTests
@@ -59,12 +60,33 @@ Public Class JobTests
         Directory.CreateDirectory(t.Folder & "signes")
         t.Write("MandatAl", Header("VRAI", serial), Bordereau("1"), Piece("1"), Line("1000,00", tiers:="||T1|01|1||HÔTEL DES SÈVRES|"))
         t.Write("MandatPJ")
-        t.Run()
+        Dim zone = Environment.GetEnvironmentVariable("TZ")
+        Environment.SetEnvironmentVariable("TZ", "Pacific/Kiritimati")
+        TimeZoneInfo.ClearCachedData()
+        Try
+            Assert.Equal(TimeSpan.FromHours(14), TimeZoneInfo.Local.BaseUtcOffset)
+            t.Run()
+        Finally
+            Environment.SetEnvironmentVariable("TZ", zone)
+            TimeZoneInfo.ClearCachedData()
+        End Try
 
         Assert.Equal({"Hélios"}, t.Boxes)
         Assert.Empty(t.Written("C:\Helios\"))
         Dim signed = t.Folder & "signes/" & Assert.Single(t.Written("DEPENSES-", "signes"))
         Assert.True(t.OnUi(Function() Signature.VerifyXmlFile(signed, serial)))
+        Dim doc = XDocument.Load(signed)
+        Assert.Equal("HÔTEL DES SÈVRES", V(doc, "Nom"))
+        Dim xad As XNamespace = "http://uri.etsi.org/01903/v1.1.1#", ds As XNamespace = "http://www.w3.org/2000/09/xmldsig#"
+        Dim signingTime = Date.Parse(doc.Descendants(xad + "SigningTime").Single().Value, Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.AdjustToUniversal)
+        Assert.InRange(Date.UtcNow - signingTime, TimeSpan.Zero, TimeSpan.FromMinutes(5))
+        Assert.Equal(Numerics.BigInteger.Parse("0" & serial, Globalization.NumberStyles.HexNumber).ToString(), doc.Descendants(ds + "X509SerialNumber").Single().Value)
+        Dim hashNamedIn = Function(e As XElement) CType(CryptoConfig.CreateFromName(e.Element(xad + "DigestMethod").Attribute("Algorithm").Value), HashAlgorithm)
+        Dim certDigest = doc.Descendants(xad + "CertDigest").Single()
+        Dim certificate = Convert.FromBase64String(doc.Descendants(ds + "X509Certificate").Single().Value)
+        Assert.Equal(certDigest.Element(xad + "DigestValue").Value, Convert.ToBase64String(hashNamedIn(certDigest).ComputeHash(certificate)))
+        Dim policyHash = doc.Descendants(xad + "SigPolicyHash").Single()
+        Assert.Equal(Convert.FromBase64String(policyHash.Element(xad + "DigestValue").Value).Length * 8, hashNamedIn(policyHash).HashSize)
         Dim altered = t.Folder & "altered.xml"
         File.WriteAllText(altered, File.ReadAllText(signed).Replace("<MtHT V=""1000.00"" />", "<MtHT V=""1000.01"" />"))
         Assert.NotEqual(File.ReadAllText(signed), File.ReadAllText(altered))
