@@ -555,7 +555,7 @@ Public Class PesMandats
                     MessageBox.Show("Erreur lors de la signature du document XML ou la clé n'est pas connectée", "Erreur signature", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End If
             Catch ex As System.Security.Cryptography.CryptographicException
-
+                MessageBox.Show(ex.Message, "Erreur signature", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
             '** Destruction du fichier non Signé
             Try

@@ -10,8 +10,9 @@ Imports System.Xml
 Module Signature
 
     ''' <summary>
-    ''' Returns False when the certificate is missing, when writing fails, or when the document does
-    ''' not start with an XML declaration. Throws ArgumentNullException for missing arguments.
+    ''' Returns False when the certificate is missing, when the signature cannot be computed, when
+    ''' writing fails, or when the document does not start with an XML declaration. Throws
+    ''' ArgumentNullException for missing arguments.
     ''' </summary>
     Public Function SignXmlFile(ByVal FileName As String, ByVal SignedFileName As String, ByVal CertificateSerie As String) As Boolean
         ' Sanity Check
@@ -124,6 +125,7 @@ Module Signature
             signedXmlObj.ComputeSignature()
         Catch ex As Exception
             MsgBox(ex.Message)
+            Return False
         End Try
 
         ' Get the XML representation of the signature and save it to an XmlElement object.
@@ -199,6 +201,7 @@ Module Signature
 
         ' Load the signature node.
         ' On attend un seul node Signature
+        If nodeList.Count = 0 Then Return False
         signedXmlObj.LoadXml(nodeList.Item(0))
 
         ' Check the signature and return the result.

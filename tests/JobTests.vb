@@ -115,6 +115,18 @@ Public Class JobTests
         Assert.Equal({"Erreur lecture certificat", "Erreur signature"}, unknown.Boxes)
         Assert.Empty(unknown.Written("", "signes"))
         Assert.Empty(unknown.Written("C:\Helios\"))
+
+        Dim store = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), ".mono", "certs", "My")
+        Dim noStore As New Transfer
+        noStore.Write("MandatAl", Header("VRAI", "7777777777777777"), Bordereau("1"), Piece("1"), Line("100,00"))
+        noStore.Write("MandatPJ")
+        Directory.Move(store, store & ".away")
+        Try
+            noStore.Run()
+        Finally
+            Directory.Move(store & ".away", store)
+        End Try
+        Assert.Equal({"Erreur signature"}, noStore.Boxes)
     End Sub
 
     <Fact>
