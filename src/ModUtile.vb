@@ -8,9 +8,9 @@ Module ModUtile
         ByVal aObject As Object)
         Dim x As New XmlSerializer(aObject.GetType)
         ' Code page 28591 is ISO-8859-1. Characters outside Latin-1 are written as "?".
-        Dim s As New StreamWriter(filename, False, System.Text.Encoding.GetEncoding(28591))
-        x.Serialize(s, aObject)
-        s.Close()
+        Using s As New StreamWriter(filename, False, System.Text.Encoding.GetEncoding(28591))
+            x.Serialize(s, aObject)
+        End Using
     End Sub
 
     Public Sub SerializeObjectUtf8AndReplace(ByVal filename As String, ByVal aObject As Object)
@@ -115,18 +115,18 @@ Module ModUtile
         ' The reader sets the encoding, and the declaration inside the file is ignored. Files from
         ' SerializeObjectUtf8AndReplace are UTF-8, so they belong here and not in
         ' DeSerializeObject.
-        Dim s As New StreamReader(filename, System.Text.Encoding.UTF8)
-        DeSerializeObjectUtf8 = x.Deserialize(s)
-        s.Close()
+        Using s As New StreamReader(filename, System.Text.Encoding.UTF8)
+            DeSerializeObjectUtf8 = x.Deserialize(s)
+        End Using
     End Function
 
     Public Function DeSerializeObject(ByVal filename As String, ByVal aType As Type) As Object
         Dim x As New XmlSerializer(aType)
         ' Code page 28591 is ISO-8859-1. This matches files from SerializeObject and
         ' SerializeObjectUtf8.
-        Dim s As New StreamReader(filename, System.Text.Encoding.GetEncoding(28591))
-        DeSerializeObject = x.Deserialize(s)
-        s.Close()
+        Using s As New StreamReader(filename, System.Text.Encoding.GetEncoding(28591))
+            DeSerializeObject = x.Deserialize(s)
+        End Using
     End Function
 
 End Module
@@ -151,11 +151,11 @@ Public Class MonSignedXml
                 For Each xn As XmlNode In dob.Data
                     Dim nms As New XmlNamespaceManager(document.NameTable)
                     nms.AddNamespace("xad", "http://uri.etsi.org/01903/v1.1.1#")
-                    ' The leading // searches from the root of the document that owns xn, not
-                    ' only beneath xn. If idValue contains a single quote, the expression is
-                    ' invalid and SelectSingleNode throws.
-                    Dim xnt As XmlNode = xn.SelectSingleNode("//xad:SignedProperties[@Id='" & idValue & "']", nms)
-                    If Not xnt Is Nothing Then Return CType(xnt, XmlElement)
+                    ' Only xn and its descendants are searched, and idValue is compared as a value,
+                    ' not put into the expression.
+                    For Each xnt As XmlElement In xn.SelectNodes("descendant-or-self::xad:SignedProperties", nms)
+                        If xnt.GetAttribute("Id") = idValue Then Return xnt
+                    Next
                 Next
             Next
         End If

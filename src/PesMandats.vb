@@ -71,6 +71,7 @@ Public Class PesMandats
         ' An empty or unreadable header ends the transfer before any XML is written.
         lLigneA = LectMandat("0001", NoFich)
         If Trim(lLigneA) = "" Then
+            FileClose(NoFich)
             Exit Sub
         End If
 
@@ -116,6 +117,7 @@ Public Class PesMandats
 
         lLigneA = LectMandat("0002", NoFich)
         If Trim(lLigneA) = "" Then
+            FileClose(NoFich)
             Exit Sub
         End If
         lLigne = Split(lLigneA, "|")
@@ -143,6 +145,7 @@ Public Class PesMandats
 
         lLigneA = LectMandat("0003", NoFich)
         If Trim(lLigneA) = "" Then
+            FileClose(NoFich)
             Exit Sub
         End If
         lLigne = Split(lLigneA, "|")
@@ -165,6 +168,7 @@ Public Class PesMandats
         lLigneA = LectMandat("0004", NoFich)
 
         If Trim(lLigneA) = "" Then
+            FileClose(NoFich)
             Exit Sub
         End If
 
@@ -512,6 +516,8 @@ Public Class PesMandats
             End If
         Catch ex As Exception
             MsgBox(ex.Message)
+        Finally
+            FileClose(NoFich)
         End Try
         '----------------------------------------------------
 

@@ -51,13 +51,14 @@ Module Signature
 
         ' On ne garde pas les espaces
         docXml.PreserveWhitespace = False
-        ' The file is UTF-8 whatever its declaration says (see SerializeObjectUtf8AndReplace), so
-        ' it is read as UTF-8; the signed copy is written the same way.
-        Dim sourceReader As New XmlTextReader(New System.IO.StreamReader(FileName, Encoding.UTF8))
-        ' With no resolver, external entities and DTDs referenced by the input are not fetched
-        ' while loading.
-        sourceReader.XmlResolver = Nothing
-        docXml.Load(sourceReader)
+        ' The file is UTF-8, as SerializeObjectUtf8AndReplace writes and declares it, so it is read
+        ' as UTF-8; the signed copy is written the same way.
+        Using sourceReader As New XmlTextReader(New System.IO.StreamReader(FileName, Encoding.UTF8))
+            ' With no resolver, external entities and DTDs referenced by the input are not fetched
+            ' while loading.
+            sourceReader.XmlResolver = Nothing
+            docXml.Load(sourceReader)
+        End Using
 
         ' Create a SignedXml object.
         Dim signedXmlObj = New MonSignedXml(docXml)
