@@ -24,7 +24,7 @@ Public Class PesMandats
     ''' The transfer runs on the UI thread, and DoEvents lets the window repaint before and after
     ''' it.
     ''' </summary>
-    Private Sub PesMandats_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Shown
+    Private Sub PesMandats_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Shown
         startMdt.Mandats.Show()
         Me.Refresh()
         Application.DoEvents()
@@ -45,17 +45,16 @@ Public Class PesMandats
         Dim lContinue As Boolean = True
         ' The value is used as a plain prefix, so M14EXP must end with a path separator.
         Dim CheminExp As String = System.Environment.GetEnvironmentVariable("M14EXP")
-        Dim lparam() As Integer
-        Dim lLigneA, lLigne(), DateHeure, fichtarb, nobord As String
-        Dim RibGuic, ExerBord As String
+        Dim lLigneA, lLigne(), DateHeure, Dematerialise, nobord As String
+        Dim SerieCertificat, ExerBord As String
         Dim DateRJ As Date
-        Dim dtpce As String
-        Dim MtHT As Decimal
-        Dim pce, BIdBord, BNBrPce As String
+        Dim LibVir1 As String
+        Dim TauxIntMor As Decimal
+        Dim CodeNatPce, TypPce As String
         Dim nbrblcpce, nbrblc, ipce, iBord As Integer
         Dim ModRglV As String
         Dim ChemSigne As String
-        Dim NatPce As TNatPceOrig
+        Dim NatPceOrig As TNatPceOrig
         Dim objectxml As String
 
 
@@ -79,15 +78,15 @@ Public Class PesMandats
         lLigne = Split(lLigneA, "|")
 
 
-        fichtarb = Trim(lLigne(5))
+        Dematerialise = Trim(lLigne(5))
         ChemSigne = Trim(lLigne(6))
         startMdt.Role = Trim(lLigne(7))
         startMdt.CodPost = Trim(lLigne(8))
         startMdt.Ville = Trim(lLigne(9))
 
         startMdt.IdSignature = "ID" & Trim(lLigne(10))
-        RibGuic = Trim(lLigne(11))
-        MtHT = CDec(lLigne(13))
+        SerieCertificat = Trim(lLigne(11))
+        TauxIntMor = CDec(lLigne(13))
 
 
         DateRJ = Date.Now
@@ -157,7 +156,7 @@ Public Class PesMandats
 
         ' Only the exact text "VRAI" marks the file as dematerialised, and the same flag later
         ' allows signing.
-        If fichtarb = "VRAI" Then
+        If Dematerialise = "VRAI" Then
             D.PES_DepenseAller.EnTeteDepense.InfoDematerialisee = New Base_Booleen
             D.PES_DepenseAller.EnTeteDepense.InfoDematerialisee.V = 1
         End If
@@ -205,24 +204,23 @@ Public Class PesMandats
                     Exit Do
                 End If
                 lLigne = Split(lLigneA, "|")
-                dtpce = Strings.Left(lLigne(4), 50)
+                LibVir1 = Strings.Left(lLigne(4), 50)
                 If (ipce = 0) Then
                     ReDim D.PES_DepenseAller.Bordereau(iBord).Piece(0)
                 Else
                     ReDim Preserve D.PES_DepenseAller.Bordereau(iBord).Piece(ipce)
                 End If
                 D.PES_DepenseAller.Bordereau(iBord).Piece(ipce) = New TPiece
-                pce = lLigne(3)
+                CodeNatPce = lLigne(3)
                 ' A nature of 18 is parsed as 16, which is the sixteenth TNatPceV member after the
                 ' shift.
-                If Trim(pce) = "18" Then
-                    pce = Str((CInt(lLigne(3)) - 2))
+                If Trim(CodeNatPce) = "18" Then
+                    CodeNatPce = Str((CInt(lLigne(3)) - 2))
                 End If
-                BIdBord = lLigne(2)
-                BNBrPce = lLigne(3)
+                TypPce = lLigne(2)
 
                 D.PES_DepenseAller.Bordereau(iBord).Piece(ipce).BlocPiece = New TBlocPiece
-                D.PES_DepenseAller.Bordereau(iBord).Piece(ipce).BlocPiece.InfoPce = ToInfoPce(lLigne(1), CType(System.Enum.Parse(GetType(TTypPceV), Str(CInt(lLigne(2)) - 1)), TTypPceV), CType(System.Enum.Parse(GetType(TNatPceV), Str(CInt(pce) - 1)), TNatPceV), lLigne(4), lLigne(8))
+                D.PES_DepenseAller.Bordereau(iBord).Piece(ipce).BlocPiece.InfoPce = ToInfoPce(lLigne(1), CType(System.Enum.Parse(GetType(TTypPceV), Str(CInt(lLigne(2)) - 1)), TTypPceV), CType(System.Enum.Parse(GetType(TNatPceV), Str(CInt(CodeNatPce) - 1)), TNatPceV), lLigne(4), lLigne(8))
 
                 nbrblcpce = 0
 
@@ -257,9 +255,9 @@ Public Class PesMandats
                 ModRglV = lLigne(4)
 
                 If Not (Trim(lLigne(1)) = "") Then
-                    ' Field 13 of the 0001 record (MtHT) is passed as the late-interest rate. A
-                    ' zero value leaves the interest code and rate out.
-                    D.PES_DepenseAller.Bordereau(iBord).Piece(ipce).BlocPiece.DGP = Todgp(BDDGP, lLigne(1), lLigne(2), lLigne(3), MtHT)
+                    ' The late-interest rate is field 13 of the 0001 record. A zero value leaves the
+                    ' interest code and rate out.
+                    D.PES_DepenseAller.Bordereau(iBord).Piece(ipce).BlocPiece.DGP = Todgp(BDDGP, lLigne(1), lLigne(2), lLigne(3), TauxIntMor)
                 End If
 
                 nbrblc = 0
@@ -279,7 +277,7 @@ Public Class PesMandats
                     ' The piece object, cut to 50 characters, is kept as the transfer label only
                     ' for payment modes 3, 5 and 6. For any other mode LibVir1 is left out.
                     If CInt(ModRglV) <> 3 And CInt(ModRglV) <> 5 And CInt(ModRglV) <> 6 Then
-                        dtpce = ""
+                        LibVir1 = ""
                     End If
 
                     D.PES_DepenseAller.Bordereau(iBord).Piece(ipce).LigneDePiece(nbrblc) = New TLigneDePiece
@@ -289,7 +287,7 @@ Public Class PesMandats
                     ' IdLigne is the 1-based position of the line within its piece, not a value
                     ' from the file. Field 7 goes to a Boolean parameter, so it must convert with
                     ' CBool.
-                    D.PES_DepenseAller.Bordereau(iBord).Piece(ipce).LigneDePiece(nbrblc).BlocLignePiece.InfoLignePce = ToInfoLignePce(CStr(nbrblc + 1), lLigne(2), lLigne(3), lLigne(4), lLigne(5), lLigne(6), lLigne(7), lLigne(8), lLigne(9), CType(System.Enum.Parse(GetType(TCodePaiementV), Str(CInt(ModRglV) - 1)), TCodePaiementV), dtpce, lLigne(10))
+                    D.PES_DepenseAller.Bordereau(iBord).Piece(ipce).LigneDePiece(nbrblc).BlocLignePiece.InfoLignePce = ToInfoLignePce(CStr(nbrblc + 1), lLigne(2), lLigne(3), lLigne(4), lLigne(5), lLigne(6), lLigne(7), lLigne(8), lLigne(9), CType(System.Enum.Parse(GetType(TCodePaiementV), Str(CInt(ModRglV) - 1)), TCodePaiementV), LibVir1, lLigne(10))
 
                     lLigneA = LectMandat("0010", NoFich)
 
@@ -298,23 +296,23 @@ Public Class PesMandats
 
                         If Trim(lLigne(2)) <> "" Then
 
-                            NatPce = New TNatPceOrig
+                            NatPceOrig = New TNatPceOrig
 
                             ' Codes outside 1 to 4 keep the default of V.
                             If CInt(lLigne(1)) = 1 Then
-                                NatPce.V = TNatPceOrigV.Item01
+                                NatPceOrig.V = TNatPceOrigV.Item01
                             End If
                             If CInt(lLigne(1)) = 2 Then
-                                NatPce.V = TNatPceOrigV.Item02
+                                NatPceOrig.V = TNatPceOrigV.Item02
                             End If
                             If CInt(lLigne(1)) = 3 Then
-                                NatPce.V = TNatPceOrigV.Item03
+                                NatPceOrig.V = TNatPceOrigV.Item03
                             End If
                             If CInt(lLigne(1)) = 4 Then
-                                NatPce.V = TNatPceOrigV.Item04
+                                NatPceOrig.V = TNatPceOrigV.Item04
                             End If
                             D.PES_DepenseAller.Bordereau(iBord).Piece(ipce).LigneDePiece(nbrblc).BlocLignePiece.RattachPiece = _
-                            ToRattachPiece(CType(System.Enum.Parse(GetType(TNatPceOrigV), NatPce.V), TNatPceOrigV), _
+                            ToRattachPiece(NatPceOrig.V, _
                                            lLigne(2), lLigne(3), lLigne(4))
                         End If
                     Else
@@ -406,9 +404,9 @@ Public Class PesMandats
 
                     D.PES_DepenseAller.Bordereau(iBord).Piece(ipce).LigneDePiece(nbrblc).Tiers.InfoTiers = _
                     ToInfoTiers(lLigne(1), _
-                   CType(System.Enum.Parse(GetType(TNatIdTiersV), natid.V), TNatIdTiersV), _
+                   natid.V, _
                    lLigne(3), _
-                   CType(System.Enum.Parse(GetType(TCatTiersV), catiers.V), TCatTiersV), _
+                   catiers.V, _
                    CType(System.Enum.Parse(GetType(TNatJurV), Str(CInt(lLigne(5)) - 1)), TNatJurV), _
                             lLigne(6), lLigne(7), lLigne(8))
 
@@ -435,7 +433,7 @@ Public Class PesMandats
                     lLigne = Split(lLigneA, "|")
                     ' A bank account is attached only for payment modes 3, 5, 6 or 10 and for
                     ' piece types other than 3 and 4. Fields 1, 2, 3 and 6 must also be filled.
-                    If (CInt(ModRglV) = 3 Or CInt(ModRglV) = 5 Or CInt(ModRglV) = 6 Or CInt(ModRglV) = 10) And (CInt(BIdBord) <> 3 And BIdBord <> 4) And (CInt(ModRglV) <> 1 And CInt(ModRglV) <> 4 And CInt(ModRglV) <> 11) Then
+                    If (CInt(ModRglV) = 3 Or CInt(ModRglV) = 5 Or CInt(ModRglV) = 6 Or CInt(ModRglV) = 10) And (CInt(TypPce) <> 3 And TypPce <> 4) And (CInt(ModRglV) <> 1 And CInt(ModRglV) <> 4 And CInt(ModRglV) <> 11) Then
                         If Not (lLigne(1) = "") And Not (lLigne(2) = "") And Not (lLigne(3) = "") And Not (lLigne(3) = "") And Not (lLigne(6) = "") Then
                             D.PES_DepenseAller.Bordereau(iBord).Piece(ipce).LigneDePiece(nbrblc).Tiers.CpteBancaire = _
                                   ToCpteBancaire(lLigne(1), lLigne(2), lLigne(3), lLigne(4), lLigne(5), lLigne(6), lLigne(7), lLigne(8), lLigne(9), lLigne(10))
@@ -461,10 +459,7 @@ Public Class PesMandats
 
         ' Once the vouchers file is closed, the attachments file MandatPJ is read, with iBord
         ' reused as the attachment index.
-        ReDim lparam(0)
-        lparam(0) = NoFich
-        ' FileClose takes the file numbers as an array.
-        FileClose(lparam)
+        FileClose(NoFich)
         NoFich = FreeFile()
         iBord = 0
         Try
@@ -524,21 +519,21 @@ Public Class PesMandats
         ModUtile.SerializeObjectUtf8AndReplace("C:\Helios\" & objectxml & ".xml", D)
 
 
-        ' Signing needs both the "VRAI" flag and a non-empty RibGuic, which is handed to both
+        ' Signing needs both the "VRAI" flag and a certificate serial, which is handed to both
         ' signing and verification. Without them the unsigned file stays in C:\Helios.
-        If fichtarb = "VRAI" And Trim(RibGuic) <> "" Then
+        If Dematerialise = "VRAI" And Trim(SerieCertificat) <> "" Then
             Try
                 Contenu.Text = "SIGNATURE DU DOCUMENT"
                 Me.Refresh()
                 Application.DoEvents()
-                If (Signature.SignXmlFile("C:\Helios\" & objectxml & ".xml", "C:\Helios\Signe" & objectxml & ".xml", RibGuic)) Then
+                If (Signature.SignXmlFile("C:\Helios\" & objectxml & ".xml", "C:\Helios\Signe" & objectxml & ".xml", SerieCertificat)) Then
                     Contenu.Text = "VERIFICATION DE LA SIGNATURE"
                     Me.Show()
                     Me.Activate()
                     Me.Refresh()
                     System.Threading.Thread.Sleep(1000)
                     Application.DoEvents()
-                    If (Signature.VerifyXmlFile("C:\Helios\Signe" & objectxml & ".xml", RibGuic)) Then
+                    If (Signature.VerifyXmlFile("C:\Helios\Signe" & objectxml & ".xml", SerieCertificat)) Then
                         Contenu.Text = "DOCUMENT SIGNE VALIDE"
                         Me.Show()
                         Me.Activate()
