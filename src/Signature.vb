@@ -31,15 +31,14 @@ Module Signature
 
         If (CertificateSerie = Nothing) Then
             MessageBox.Show("CertificateSerie est vide")
-            Throw New System.ArgumentNullException("SubjectName")
+            Throw New System.ArgumentNullException("CertificateSerie")
         End If
 
         'On récupère le certificat du PC
-        certificat = GetCertificateBySubject(CertificateSerie)
+        certificat = GetCertificateBySerial(CertificateSerie)
 
-        ' The lookup matches on the certificate serial number string, not the subject. The module
-        ' field certificat is also read later by QualifyingProperties, so it must be assigned
-        ' before CreateDataObject runs.
+        ' The module field certificat is also read later by QualifyingProperties, so it must be
+        ' assigned before CreateDataObject runs.
         If certificat Is Nothing Then
             MessageBox.Show(("Le certificat est introuvable (Erreur dans SignXmlFile)"), ("Erreur lecture certificat"), MessageBoxButtons.OK, MessageBoxIcon.Error)
             resultado = False
@@ -114,7 +113,7 @@ Module Signature
         signedXmlObj.KeyInfo = certKeyInfo
 
         'Ajout des signatures qualifiées du certificat X509
-        Dim myDataObject As New DataObject()
+        Dim myDataObject As DataObject
         ' CreateDataObject reads certificat and IdSignature, so it must run after the certificate
         ' lookup above.
         myDataObject = CreateDataObject()
@@ -169,11 +168,11 @@ Module Signature
 
         If (CertificateSerie = Nothing) Then
             MessageBox.Show("CertificateSerie est vide")
-            Throw New System.ArgumentNullException("CertificateSubject")
+            Throw New System.ArgumentNullException("CertificateSerie")
         End If
 
         'On récupère le certificat du PC
-        certificat = GetCertificateBySubject(CertificateSerie)
+        certificat = GetCertificateBySerial(CertificateSerie)
 
         ' The signature is checked against this store certificate rather than the one in KeyInfo.
         ' With verifySignatureOnly set to True, the certificate itself is not validated.
@@ -213,10 +212,10 @@ Module Signature
     ''' Searches the current user's personal store and returns the first certificate whose serial
     ''' number string equals the argument exactly. Returns Nothing when none matches.
     ''' </summary>
-    Public Function GetCertificateBySubject(ByVal CertificateSerie As String) As X509Certificate2
+    Public Function GetCertificateBySerial(ByVal CertificateSerie As String) As X509Certificate2
 
         If (CertificateSerie = Nothing) Then
-            Throw New ArgumentNullException("CertificateSubject")
+            Throw New ArgumentNullException("CertificateSerie")
         End If
 
         Dim cert As X509Certificate2 = Nothing
@@ -281,7 +280,6 @@ Module Signature
     Public Function QualifyingProperties(ByVal xmlDoc As XmlDocument, ByVal xmlDsigUrl As String) As XmlNode
 
         Dim xadesUrl As String = "http://uri.etsi.org/01903/v1.1.1#"
-        Dim dsigUrl As String = "http://www.w3.org/2000/09/xmldsig#"
 
         Dim qualifyingPropertiesElem As XmlElement = xmlDoc.CreateElement("xad", "QualifyingProperties", xadesUrl)
         qualifyingPropertiesElem.Attributes.Append(xmlDoc.CreateAttribute("Target"))
@@ -292,7 +290,7 @@ Module Signature
         ' Pairs with the Uri of the second reference in SignXmlFile.
         signedPropertiesElem.SetAttribute("Id", IdSignature & "_SIG_1_SP")
 
-        Dim signedSigPropersQualifyingElem As XmlElement = xmlDoc.CreateElement("xad", "SignedSignatureProperties", xadesUrl)
+        Dim signedSignaturePropertiesElem As XmlElement = xmlDoc.CreateElement("xad", "SignedSignatureProperties", xadesUrl)
 
 
         Dim signingTimeElem As XmlElement = xmlDoc.CreateElement("xad", "SigningTime", xadesUrl)
@@ -314,7 +312,7 @@ Module Signature
 
         'SerialNumber
         Dim issuerSerialElem As XmlElement = xmlDoc.CreateElement("xad", "IssuerSerial", xadesUrl)
-        Dim X509IssuerNameElem As XmlElement = xmlDoc.CreateElement("ds", "X509IssuerName", dsigUrl)
+        Dim X509IssuerNameElem As XmlElement = xmlDoc.CreateElement("ds", "X509IssuerName", xmlDsigUrl)
         ' Uses the issuer distinguished name exactly as X509Certificate2.Issuer formats it.
         X509IssuerNameElem.InnerText = certificat.Issuer
         issuerSerialElem.AppendChild(X509IssuerNameElem)
@@ -323,7 +321,7 @@ Module Signature
         'SerialNumber est en hexadécimal : il est converti en décimal par tranches de 12 digits,
         'accumulées dans un entier sans limite de taille
 
-        Dim X509SerialNumberElem As XmlElement = xmlDoc.CreateElement("ds", "X509SerialNumber", dsigUrl)
+        Dim X509SerialNumberElem As XmlElement = xmlDoc.CreateElement("ds", "X509SerialNumber", xmlDsigUrl)
 
         Dim serialValue As System.Numerics.BigInteger = 0
 
@@ -423,18 +421,18 @@ Module Signature
         ' The appends below follow the XAdES sequence for SignedSignatureProperties: SigningTime,
         ' SigningCertificate, SignaturePolicyIdentifier, SignatureProductionPlace, SignerRole.
         ' Reordering them breaks schema validation.
-        signedSigPropersQualifyingElem.AppendChild(signingTimeElem)
+        signedSignaturePropertiesElem.AppendChild(signingTimeElem)
 
-        signedSigPropersQualifyingElem.AppendChild(signingCertificateElem)
+        signedSignaturePropertiesElem.AppendChild(signingCertificateElem)
 
-        signedSigPropersQualifyingElem.AppendChild(signaturePolicyIdentifierElem)
+        signedSignaturePropertiesElem.AppendChild(signaturePolicyIdentifierElem)
 
-        signedSigPropersQualifyingElem.AppendChild(signatureProductionPlaceElem)
+        signedSignaturePropertiesElem.AppendChild(signatureProductionPlaceElem)
 
-        signedSigPropersQualifyingElem.AppendChild(signerRoleElem)
+        signedSignaturePropertiesElem.AppendChild(signerRoleElem)
 
 
-        signedPropertiesElem.AppendChild(signedSigPropersQualifyingElem)
+        signedPropertiesElem.AppendChild(signedSignaturePropertiesElem)
 
         qualifyingPropertiesElem.AppendChild(signedPropertiesElem)
 
