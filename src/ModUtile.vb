@@ -67,7 +67,6 @@ Module ModUtile
 
 
         Dim x As New XmlSerializer(aObject.GetType)
-        Dim Utf8Enc As New System.Text.UTF8Encoding(False)
         ' ouverture du fichier à vide pour écraser le contenu precedemment créé
         Dim LatinEnc As System.Text.Encoding = System.Text.Encoding.GetEncoding("ISO-8859-1")
         Dim sw As New StreamWriter(filename, False, LatinEnc)
@@ -132,8 +131,6 @@ Module ModUtile
 End Module
 
 
-#Disable Warning BC42105 ' La fonction ne renvoie pas de valeur dans tous les chemins d'accès de code
-#Disable Warning BC42106 ' La valeur de retour de la fonction « S » n'est pas affectée dans tous les chemins d'accès de code
 Public Class MonSignedXml
     Inherits SignedXml
     Public Sub New(ByVal doc As XmlDocument)
@@ -162,8 +159,6 @@ Public Class MonSignedXml
         Return xeRet
     End Function
 End Class
-#Enable Warning BC42106 ' La valeur de retour de la fonction « S » n'est pas affectée dans tous les chemins d'accès de code
-#Enable Warning BC42105 ' La fonction ne renvoie pas de valeur dans tous les chemins d'accès de code
 
 ''' <summary>
 ''' The root element is in the PES aller namespace. Its children are Unqualified, so they carry no
