@@ -318,30 +318,12 @@ Module Signature
         issuerSerialElem.AppendChild(X509IssuerNameElem)
 
         '########################################################
-        'SerialNumber est en hexadécimal : il est converti en décimal par tranches de 12 digits,
-        'accumulées dans un entier sans limite de taille
+        'SerialNumber est en hexadécimal : il est écrit en décimal. Le "0" de tête garde la valeur
+        'positive quand le premier chiffre hexadécimal est 8 ou plus.
 
         Dim X509SerialNumberElem As XmlElement = xmlDoc.CreateElement("ds", "X509SerialNumber", xmlDsigUrl)
 
-        Dim serialValue As System.Numerics.BigInteger = 0
-
-        Dim currentLongDigit As Integer = 0
-        Dim remainderLongDigit As Integer = 12  'Nombre de digits traités à chaque fois
-
-        While True
-            Dim nextLongDigit As Integer = currentLongDigit + remainderLongDigit
-            If nextLongDigit >= certificat.SerialNumber.Length Then
-                'Ajustement : On est trop près de la fin de la chaine
-                remainderLongDigit = certificat.SerialNumber.Length - currentLongDigit
-            End If
-            Dim tempLongSerial As Long = Long.Parse(certificat.SerialNumber.Substring(currentLongDigit, remainderLongDigit), System.Globalization.NumberStyles.AllowHexSpecifier)
-            serialValue = serialValue * System.Numerics.BigInteger.Pow(16, remainderLongDigit) + tempLongSerial
-            If nextLongDigit >= certificat.SerialNumber.Length Then
-                'Sortir de la boucle si on est arrivé au bout
-                Exit While
-            End If
-            currentLongDigit += remainderLongDigit
-        End While
+        Dim serialValue As System.Numerics.BigInteger = System.Numerics.BigInteger.Parse("0" & certificat.SerialNumber, System.Globalization.NumberStyles.AllowHexSpecifier)
         X509SerialNumberElem.InnerText = serialValue.ToString
         '#################################################################################
 
